@@ -31,9 +31,9 @@ Public Class Form1
         ' Bytes per pixel picks the pixel format, e.g. 24 bits per pixel gives 3 and 32 gives 4.
         mPf = PixelFormatInBytes(CInt(BitsPerPixel / 8))
 
-        ' Stride is passed through as reported, since rows may be padded beyond width times bytes
-        ' per pixel.
-        PictureBox1.Image = ArrayToBitmapData(VideoIn.ImageByteArray, ImageSize, mPf, Stride, False)
+        ' The picture gets a copy of the frame, whose rows are padded like the frame's: GDI+ under
+        ' Mono draws no 24-bit bitmap that only wraps the frame buffer.
+        PictureBox1.Image = ArrayToBitmapData(VideoIn.ImageByteArray, ImageSize, mPf, Stride, True)
 
     End Sub
 
@@ -65,10 +65,10 @@ Public Class Form1
             'Start capturing
             VideoIn.Play = True
 
-            ' Dongle is only ever raised to DONGLE1_ENABLED here; a higher value is left
+            ' Dongle is only ever raised to Normal here; a higher value is left
             ' unchanged.
-            If VideoIn.Dongle < TB_Interface.clsInterfaces.DongleEnum.DONGLE1_ENABLED Then
-                VideoIn.Dongle = TB_Interface.clsInterfaces.DongleEnum.DONGLE1_ENABLED
+            If VideoIn.Dongle < TB_Interface.clsInterfaces.DongleEnum.Normal Then
+                VideoIn.Dongle = TB_Interface.clsInterfaces.DongleEnum.Normal
             End If
         Else
             ' With an empty list nothing is connected and Play is not set.

@@ -82,7 +82,7 @@ Imports TB_Interface.Imaging.modImaging
 
     Public Event ImageArrayIsReady(ByVal ImageIdentifier As Integer, ByVal ImageSize As System.Drawing.Size, ByVal BitsPerPixel As Integer, ByVal Stride As Integer) Implements VideoInputInterface.ImageArrayIsReady
     Public Event PlayStateHasChanged(ByVal NewPlayState As Boolean) Implements VideoInputInterface.PlayStateHasChanged
-    Public Event SendCommand(ByVal Cmd As String, ByVal Value As Object) Implements GlobalInterface.SendCommand
+    Public Event SendCommand(ByVal Sender As Object, ByVal Cmd As String, ByRef Value As Object) Implements GlobalInterface.SendCommand
     Public Event KeyboardKeyDownEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Implements MouseKeyOutInterface.KeyboardKeyDownEvent
     Public Event KeyboardKeyPressEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Implements MouseKeyOutInterface.KeyboardKeyPressEvent
     Public Event KeyboardKeyUpEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Implements MouseKeyOutInterface.KeyboardKeyUpEvent
@@ -90,7 +90,7 @@ Imports TB_Interface.Imaging.modImaging
     Public Event MouseMoveEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Implements MouseKeyOutInterface.MouseMoveEvent
     Public Event MouseUpEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Implements MouseKeyOutInterface.MouseUpEvent
 
-    Public ReadOnly Property ClassIcon48x48 As Bitmap Implements VideoInputInterface.ClassIcon48x48, MouseKeyOutInterface.ClassIcon48x48
+    Public ReadOnly Property ClassIcon48x48 As Bitmap Implements VideoInputInterface.ClassIcon48x48
         Get
             Return My.Resources.DirectX_Logo
         End Get
@@ -185,7 +185,7 @@ Imports TB_Interface.Imaging.modImaging
     End Function
 
 
-    Public Property CurrentImage As Bitmap Implements VideoInputInterface.CurrentImage
+    Public Property CurrentImage As Bitmap
         Get
             SyncLock ImageSyncLockCurrentImage
                 ' Each call rebuilds the bitmap from the shared buffer as 24bpp, using the last
@@ -208,7 +208,7 @@ Imports TB_Interface.Imaging.modImaging
     ''' Appends device names to L and keeps any entries already in it. Any error ends the method and
     ''' leaves L with the names added so far.
     ''' </summary>
-    Public Sub GetCameras(ByRef L As List(Of String))
+    Public Sub GetCameras(ByRef L As List(Of String)) Implements VideoInputInterface.GetCameras
         ' Liefert die Geräte, die einen entsprechendes Livebild erzeugen
 
         On Error GoTo L0
@@ -247,7 +247,7 @@ Imports TB_Interface.Imaging.modImaging
 L0:
     End Sub
 
-    Public Function DisconnectFromCamera() As Integer
+    Public Function DisconnectFromCamera() As Integer Implements VideoInputInterface.DisconnectFromCamera
         ' Each release step runs even if an earlier one fails.
         On Error Resume Next
 
@@ -905,12 +905,12 @@ L0:
         'Get Image
         YuyBoIsNew = CreateBitmapArray(m_ImageSize, m_BitsPerPixel, m_Stride)
 
-        ' The demo watermark is applied only when the licence level is Limited or lower. If
+        ' The demo watermark is applied only when the licence level is Demo or lower. If
         ' drawing throws, the frame is sent without it.
         If Now.Year > 2009 Then
-            If cDongle.GetDongle(MyBase.ToString()) <= TB_Interface.clsInterfaces.DongleEnum.Limited Then
+            If cDongle.GetDongle(MyBase.ToString()) <= TB_Interface.clsInterfaces.DongleEnum.Demo Then
                 Try
-                    Dim bmp = ArrayToBitmapData(m_ImageBufferArray, m_ImageSize, PixelFormatInBytes(m_BitsPerPixel / 8), m_Stride, False)
+                    Dim bmp = ArrayToBitmapData(m_ImageBufferArray, m_ImageSize, PixelFormatInBytes(m_BitsPerPixel / 8), m_Stride, True)
                     Using g = Graphics.FromImage(bmp)
                         ' Ticks are 100 ns units, so 2,500,000 ticks is 0.25 s. The text moves one
                         ' pixel every quarter second and wraps at the image width; at 640 pixels
@@ -1095,7 +1095,7 @@ L0:
         End Set
     End Property
 
-    Public Property ClassDescription As String Implements GlobalInterface.ClassDescription, MouseKeyOutInterface.ClassDescription
+    Public Property ClassDescription As String Implements GlobalInterface.ClassDescription
         Get
             Return m_ClassDescription
         End Get
@@ -1105,12 +1105,12 @@ L0:
         End Set
     End Property
 
-    Function ReceiveCommand(ByVal Cmd As String, ByVal Value As Object) As Integer Implements GlobalInterface.ReceiveCommand, MouseKeyOutInterface.ReceiveCommand
+    Function ReceiveCommand(ByVal Cmd As String, ByVal Value As Object) As Integer Implements GlobalInterface.ReceiveCommand
 
     End Function
 
 
-    Public Property ClassOrdnerNumber As Integer Implements GlobalInterface.ClassOrdnerNumber, MouseKeyOutInterface.ClassOrdnerNumber
+    Public Property ClassOrdnerNumber As Integer Implements GlobalInterface.ClassOrdnerNumber
         Get
             Return m_ClassOrdnerNumber
         End Get
@@ -1129,34 +1129,34 @@ L0:
     End Property
 
 
-    Public Sub KeyboardKeyDownExt(sender As Object, e As KeyEventArgs) Implements MouseKeyOutInterface.KeyboardKeyDown
+    Public Sub KeyboardKeyDownExt(sender As Object, e As KeyEventArgs) Implements MouseKeyInInterface.KeyboardKeyDownExt
 
     End Sub
 
-    Public Sub KeyboardKeyPressExt(sender As Object, e As KeyPressEventArgs) Implements MouseKeyOutInterface.KeyboardKeyPress
+    Public Sub KeyboardKeyPressExt(sender As Object, e As KeyPressEventArgs) Implements MouseKeyInInterface.KeyboardKeyPressExt
 
     End Sub
 
-    Public Sub KeyboardKeyUpExt(sender As Object, e As KeyEventArgs) Implements MouseKeyOutInterface.KeyboardKeyUp
+    Public Sub KeyboardKeyUpExt(sender As Object, e As KeyEventArgs) Implements MouseKeyInInterface.KeyboardKeyUpExt
 
     End Sub
 
-    Public Sub MouseDownExt(sender As Object, e As MouseEventArgs) Implements MouseKeyOutInterface.MouseDown
+    Public Sub MouseDownExt(sender As Object, e As MouseEventArgs) Implements MouseKeyInInterface.MouseDownExt
 
     End Sub
 
-    Public Sub MouseMoveExt(sender As Object, e As MouseEventArgs) Implements MouseKeyOutInterface.MouseMove
+    Public Sub MouseMoveExt(sender As Object, e As MouseEventArgs) Implements MouseKeyInInterface.MouseMoveExt
 
     End Sub
 
-    Public Sub MouseUpExt(sender As Object, e As MouseEventArgs) Implements MouseKeyOutInterface.MouseUp
+    Public Sub MouseUpExt(sender As Object, e As MouseEventArgs) Implements MouseKeyInInterface.MouseUpExt
 
     End Sub
 
 
 #End Region
 
-    Public Property LinkId As Integer Implements VideoInputInterface.LinkId, GlobalInterface.LinkId, MouseKeyOutInterface.LinkId
+    Public Property LinkId As Integer Implements VideoInputInterface.LinkId
         Get
             Return m_LinkId
         End Get
@@ -1183,22 +1183,22 @@ L0:
     End Sub
 
 
-    Public Property Dongle As DongleEnum Implements GlobalInterface.Dongle, MouseKeyOutInterface.Dongle
+    Public Property Dongle As DongleEnum Implements GlobalInterface.Dongle
         Get
             Return cDongle.GetDongle(MyBase.ToString())
         End Get
         Set(value As DongleEnum)
-            ' Values above Unlimited ask the host for a dongle and keep the current level if the
-            ' answer is NoDongle. Unlimited is downgraded to Limited unless the stored DirectShow
+            ' Values above Normal ask the host for a dongle and keep the current level if the
+            ' answer is None. Normal is downgraded to Demo unless the stored DirectShow
             ' dongle setting has the expected text.
-            If value > DongleEnum.Unlimited Then
+            If value > DongleEnum.Normal Then
                 Dim d As DongleEnum = TB_Interface.Functions.modFunctions.DongleRequest(MyBase.ToString())
-                If d <> DongleEnum.NoDongle Then
+                If d <> DongleEnum.None Then
                     cDongle.SetDongle(MyBase.ToString(), d)
                 End If
             Else
-                If value = DongleEnum.Unlimited AndAlso GetSetting("TB-WebCam_Net", "Dongle", "DirectShow", "") <> "ALTAZO GmbH" Then
-                    value = DongleEnum.Limited
+                If value = DongleEnum.Normal AndAlso GetSetting("TB-WebCam_Net", "Dongle", "DirectShow", "") <> "ALTAZO GmbH" Then
+                    value = DongleEnum.Demo
                 End If
 
                 cDongle.SetDongle(MyBase.ToString(), value)
@@ -1206,13 +1206,13 @@ L0:
         End Set
     End Property
 
-    Public ReadOnly Property HasOptionsDialog As Boolean Implements VideoInputInterface.HasOptionsDialog, GlobalInterface.HasOptionsDialog
+    Public ReadOnly Property HasOptionsDialog As Boolean Implements VideoInputInterface.HasOptionsDialog
         Get
             Return True
         End Get
     End Property
 
-    Public Function ShowOptionsDialog() As Boolean Implements VideoInputInterface.ShowOptionsDialog, GlobalInterface.ShowOptionsDialog
+    Public Function ShowOptionsDialog() As Boolean Implements VideoInputInterface.ShowOptionsDialog
         If MessageBox.Show("Use memory flip (Otherwise image is upside down)?", "DirectX", MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes Then
             m_FlipMemory = True
         Else
