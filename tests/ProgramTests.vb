@@ -142,4 +142,18 @@ Public Class ProgramTests
         f.Close()
     End Sub
 
+    <Fact>
+    Public Sub Closing_ReleasesTheCapture()
+        Dim f As Form1 = Open("Webcam")
+        Start(f)
+        Dim dx As clsDx = VideoIn(f)
+        Dim frames As Integer
+        AddHandler dx.ImageArrayIsReady, Sub(id, size, bpp, stride) frames += 1
+        f.Close()
+
+        Assert.False(dx.IsConnected)
+        PumpUntil(Function() False, 300)
+        Assert.Equal(0, frames)
+    End Sub
+
 End Class

@@ -1170,6 +1170,7 @@ L0:
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
+            DisconnectFromCamera()
             Me.Finalize()
         End If
         Me.disposedValue = True
