@@ -299,10 +299,10 @@ Public Module modMath
         Dim counter As Integer = 0
         While size >= base
             ' Without rounding, scaling stops at the first step that would leave a fraction, so
-            ' 1500 stays in Hz. With rounding, Floor drops the remainder at every step, so 1500
-            ' becomes 1 before it is formatted with the unit KHz.
+            ' 1500 stays in Hz. With rounding, the fraction is kept and rounded to Digits when
+            ' formatted, so 1500 gives 1.5KHz.
             If AllowRound = False AndAlso GetDecimals(size / base) > 0 Then Exit While
-            size = System.Math.Floor(size / base)
+            size = size / base
             counter += 1
         End While
         Try
