@@ -273,7 +273,7 @@ Namespace TB.FileSystem
             On Error Resume Next
             If NewDataLen = -1 Then NewDataLen = Len(NewData)
             If NewDataLen = -1 Then NewDataLen = Marshal.SizeOf(NewData)
-            If NewDataLen = -1 Then NewDataLen = Marshal.SizeOf(NewData(0)) * UBound(NewData)
+            If NewDataLen = -1 Then NewDataLen = Marshal.SizeOf(NewData(0)) * (UBound(NewData) + 1)
             If NewDataLen = -1 Then NewDataLen = UBound(NewData)
             If NewDataLen = -1 Then
                 MemStream = CType(NewData, UnmanagedMemoryStream)
