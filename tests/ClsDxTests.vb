@@ -93,22 +93,25 @@ Public Class ClsDxTests
         End Using
     End Sub
 
+    ' Gray pixels in the top rows, where only the watermark draws gray.
+    Private Shared Function WatermarkPixels(ByVal b As Bitmap) As Integer
+        For y As Integer = 0 To 14
+            For x As Integer = 0 To b.Width - 1
+                Dim c As Color = b.GetPixel(x, y)
+                If c.GetSaturation() < 0.1 AndAlso c.GetBrightness() > 0.2 AndAlso c.GetBrightness() < 0.8 Then WatermarkPixels += 1
+            Next
+        Next
+    End Function
+
     <Fact>
     Public Sub Frames_CarryTheDemoWatermark_AtTheUnlicensedLevel()
         Using dx As clsDx = Connected("Webcam")
             dx.Dongle = DongleEnum.None
             dx.Play = True
             WaitFrames(dx)
-            Dim b As Bitmap = dx.CurrentImage
-            Dim gray As Integer
-            For y As Integer = 0 To 14
-                For x As Integer = 0 To b.Width - 1
-                    Dim c As Color = b.GetPixel(x, y)
-                    If c.GetSaturation() < 0.1 AndAlso c.GetBrightness() > 0.2 AndAlso c.GetBrightness() < 0.8 Then gray += 1
-                Next
-            Next
 
-            Assert.True(gray > 0)
+            ' The watermark moves along the top and wraps, so a frame or two may show none of it.
+            Assert.True(PumpUntil(Function() WatermarkPixels(dx.CurrentImage) > 0))
         End Using
     End Sub
 
