@@ -26,27 +26,13 @@ Namespace FSFWRAPLib
 
         ' The cameras for the video input category, nothing for any other.
         Public Function Category(ByVal Guid As String) As IVBCollection
-            Dim L As New List(Of FilterClass)
+            Dim L As New List(Of Object)
             If String.Equals(Guid, VideoInputCategory, StringComparison.OrdinalIgnoreCase) Then
                 For Each d As Device In Device.All()
                     L.Add(New FilterClass(d))
                 Next
             End If
-            Return New VBCollection(L)
-        End Function
-    End Class
-
-    Friend Class VBCollection
-        Implements IVBCollection
-
-        Private ReadOnly m_Items As IEnumerable
-
-        Public Sub New(ByVal Items As IEnumerable)
-            m_Items = Items
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_Items.GetEnumerator()
+            Return New AMCollection(L)
         End Function
     End Class
 

@@ -52,8 +52,9 @@ Namespace QuartzTypeLib
         End Sub
     End Class
 
+    ' Also the collection of FSFWRAPLib, whose For Each walks it.
     Friend Class AMCollection
-        Implements IAMCollection, IEnumerable
+        Implements IAMCollection, FSFWRAPLib.IVBCollection
 
         Private ReadOnly m_Items As List(Of Object)
 
