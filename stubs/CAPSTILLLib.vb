@@ -21,22 +21,14 @@ Namespace CAPSTILLLib
     Public Class VBGrabberClass
         Implements VBGrabber
 
-        Private m_Filter As IFilterInfo
         Private m_Frames As Integer
         Private m_Bits As IntPtr
 
         Public Property FilterInfo As IFilterInfo Implements VBGrabber.FilterInfo
-            Get
-                Return m_Filter
-            End Get
-            Set(ByVal value As IFilterInfo)
-                m_Filter = value
-            End Set
-        End Property
 
         ' A new frame while the graph runs and a camera feeds the grabber's input, else Nothing.
         Public Function CapToMem() As IBitmapAccess Implements VBGrabber.CapToMem
-            Dim f As FilterInfo = m_Filter
+            Dim f As QuartzTypeLib.FilterInfo = FilterInfo
             Dim pin As PinInfo = Nothing
             f.Pins.Item(0, pin)
             If Not f.Graph.Running OrElse pin.Peer Is Nothing Then Return Nothing
