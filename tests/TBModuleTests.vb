@@ -156,6 +156,22 @@ Public Class TBModuleTests
     End Sub
 
     <Fact>
+    Public Sub Web_ReadExternalIp_FromTheVendorSiteStandInThroughTheProxy()
+        Dim port As Integer = FreePort()
+        Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VendorSite.exe")
+        Dim site As Process = Process.Start(New ProcessStartInfo("mono", """" & exe & """ http://*:" & port & "/") With {.UseShellExecute = False})
+        Dim proxy As IWebProxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", port)
+        Try
+            PumpUntil(Function() TBWeb.ReadExternalIp() <> "", 10000)
+            Assert.Equal("127.0.0.1", TBWeb.ReadExternalIp())
+        Finally
+            WebRequest.DefaultWebProxy = proxy
+            site.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Controls_FindCloneAndFade()
         Dim f As New TB_WebCam_Net_Demo1.Form1()
         Assert.Same(f.Button1, TBControls.FindControl(f, "BUTTON1"))
