@@ -81,24 +81,19 @@ Namespace QuartzTypeLib
         Implements IRegFilterInfo
 
         Private ReadOnly m_Graph As FilgraphManagerClass
-        Private ReadOnly m_Name As String
         Private ReadOnly m_Device As Device
 
         Public Sub New(ByVal Graph As FilgraphManagerClass, ByVal Name As String, ByVal Dev As Device)
             m_Graph = Graph
-            m_Name = Name
+            Me.Name = Name
             m_Device = Dev
         End Sub
 
         Public ReadOnly Property Name As String Implements IRegFilterInfo.Name
-            Get
-                Return m_Name
-            End Get
-        End Property
 
         ' Adds a new instance of this filter to the graph.
         Public Sub Filter(ByRef Obj As Object) Implements IRegFilterInfo.Filter
-            Obj = New FilterInfo(m_Graph, m_Name, m_Device)
+            Obj = New FilterInfo(m_Graph, Name, m_Device)
         End Sub
     End Class
 
@@ -108,12 +103,11 @@ Namespace QuartzTypeLib
 
         Friend ReadOnly Graph As FilgraphManagerClass
         Friend ReadOnly Device As Device
-        Private ReadOnly m_Name As String
         Private ReadOnly m_Pins As New List(Of Object)
 
         Public Sub New(ByVal FilterGraph As Object, ByVal Name As String, ByVal Dev As Device)
             Graph = FilterGraph
-            m_Name = Name
+            Me.Name = Name
             Device = Dev
             If Dev Is Nothing Then
                 m_Pins.Add(New PinInfo(Me, "Input", 0))
@@ -123,10 +117,6 @@ Namespace QuartzTypeLib
         End Sub
 
         Public ReadOnly Property Name As String Implements IFilterInfo.Name
-            Get
-                Return m_Name
-            End Get
-        End Property
 
         Public ReadOnly Property Pins As IAMCollection Implements IFilterInfo.Pins
             Get
@@ -142,27 +132,17 @@ Namespace QuartzTypeLib
         Friend Peer As PinInfo
         ' The current format of a camera's output pin.
         Friend Format As New Size(320, 240)
-        Private ReadOnly m_Name As String
-        Private ReadOnly m_Direction As Integer
 
         Public Sub New(ByVal Owner As FilterInfo, ByVal Name As String, ByVal Direction As Integer)
             Filter = Owner
-            m_Name = Name
-            m_Direction = Direction
+            Me.Name = Name
+            Me.Direction = Direction
         End Sub
 
         Public ReadOnly Property Name As String Implements IPinInfo.Name
-            Get
-                Return m_Name
-            End Get
-        End Property
 
         ' 1 output, 0 input.
         Public ReadOnly Property Direction As Integer Implements IPinInfo.Direction
-            Get
-                Return m_Direction
-            End Get
-        End Property
 
         Public Sub Connect(ByVal Pin As Object) Implements IPinInfo.Connect
             Peer = Pin
