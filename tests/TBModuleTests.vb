@@ -4,6 +4,7 @@ Imports Xunit
 Imports TBControls = In_DirectShow.TB.Controls.modControls
 Imports TBFiles = In_DirectShow.TB.FileSystem.modFileSystem
 Imports TBMath = In_DirectShow.TB.Math.modMath
+Imports TBString = In_DirectShow.TB.String.modString
 Imports TBSystem = In_DirectShow.TB.SystemMain.modSystem
 Imports TBWeb = In_DirectShow.TB.Web.modWeb
 
@@ -51,6 +52,10 @@ Public Class TBModuleTests
         ids = {1, 2, 3}
         TBMath.BubbleSort(ids, New String() {"b", "c", "a"}, False)
         Assert.Equal({2, 1, 3}, ids)
+        ' A key sorts after its own prefix.
+        ids = {1, 2, 3}
+        TBMath.BubbleSort(ids, New String() {"ab", "abc", "a"})
+        Assert.Equal({3, 1, 2}, ids)
     End Sub
 
     <Fact>
@@ -60,7 +65,10 @@ Public Class TBModuleTests
         Assert.Equal(28, t.GetSquare(), 6)
         Assert.Equal(0.93, t.GetLeftBaseRadianAngle())
         Assert.Equal(0.93, t.GetRightBaseRadianAngle())
-        Assert.Equal(53.29, t.GetLeftBaseDegreeAngle())
+        Assert.Equal(53.13, t.GetLeftBaseDegreeAngle())
+        ' The top base overhangs on the left, so the left base angle is obtuse: Atan2(4, -2).
+        Dim obtuse As New TBMath.MathTrapezoidClass(10, 4, System.Math.Sqrt(20), System.Math.Sqrt(80))
+        Assert.Equal(2.03, obtuse.GetLeftBaseRadianAngle())
     End Sub
 
     <Fact>
@@ -82,9 +90,32 @@ Public Class TBModuleTests
         Assert.False(TBFiles.SaveFile(f, CObj(Nothing)))
         Assert.Equal("", TBFiles.LoadStringFromFile(f))
 
+        Dim ints As Object = New Integer() {1, 2, 3}
+        Assert.True(TBFiles.SaveFile(f, ints))
+        Assert.Equal(12, New IO.FileInfo(f).Length)
+        ' An object that none of the size probes takes is not written, and the caller keeps it.
+        Dim list As Object = New List(Of Byte) From {1, 2}
+        Assert.False(TBFiles.SaveFile(f, list))
+        Assert.IsType(Of List(Of Byte))(list)
+        ' A file that another program reads can be loaded too.
+        Using reader As New IO.FileStream(f, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            Assert.Equal(12, TBFiles.LoadFileAsByteArray(f).Length)
+        End Using
+
+        ' Smaller data replaces larger data whole.
+        Assert.True(TBFiles.SaveFile2(f, CObj(New List(Of String) From {"a long first entry", "and a second"})))
+        Dim large As Long = New IO.FileInfo(f).Length
         Assert.True(TBFiles.SaveFile2(f, CObj(New List(Of String) From {"x"})))
+        Assert.True(New IO.FileInfo(f).Length < large)
         Assert.True(TBFiles.SaveFile2(f, Nothing))
         Assert.False(IO.File.Exists(f))
+    End Sub
+
+    <Fact>
+    Public Sub String_ExtractCapitalizeAndEncode()
+        Assert.Equal("", TBString.ExtractStringFromString("()x)", 0, "(", ")"))
+        Assert.Equal("Abc", TBString.FirstLetterUpperCase("abc"))
+        Assert.Equal("Hallo 123", TBString.TB_Decode(TBString.TB_Encode("Hallo 123")))
     End Sub
 
     <Fact>
@@ -138,14 +169,17 @@ Public Class TBModuleTests
         Using server As New HttpListener()
             server.Prefixes.Add(url)
             server.Start()
+            Dim body As Byte() = Text.Encoding.UTF8.GetBytes("Grüße" & vbNullChar & "rest")
             Dim serve As Threading.Tasks.Task = Threading.Tasks.Task.Run(
                 Sub()
-                    Dim ctx As HttpListenerContext = server.GetContext()
-                    Dim body As Byte() = Text.Encoding.UTF8.GetBytes("Grüße" & vbNullChar & "rest")
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
+                    For i As Integer = 1 To 2
+                        Dim ctx As HttpListenerContext = server.GetContext()
+                        ctx.Response.OutputStream.Write(body, 0, body.Length)
+                        ctx.Response.Close()
+                    Next
                 End Sub)
             Assert.Equal("Grüße", TBWeb.ReadWebSite(url & "page"))
+            Assert.Equal(body, TBWeb.ReadFileFromWebSite_Old(url & "page"))
             serve.Wait(5000)
         End Using
 

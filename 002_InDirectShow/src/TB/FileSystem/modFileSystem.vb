@@ -152,9 +152,8 @@ Namespace TB.FileSystem
             Dim reader As BinaryReader
 
 
-            ' Without an access argument the stream opens for reading and writing, so a read-only
-            ' file or a missing one throws.
-            fs = New FileStream(FileName, FileMode.Open)
+            ' The stream opens for reading only, so a read-only file loads too. A missing one throws.
+            fs = New FileStream(FileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(fs)
             ' The length goes through CInt, so a file of 2 GiB or more throws OverflowException.
             LoadFileAsByteArray = reader.ReadBytes(CInt(fs.Length))
@@ -269,13 +268,13 @@ Namespace TB.FileSystem
             End If
 
             ' Each length probe below may fail silently. NewDataLen then stays -1 and the next
-            ' probe runs. Only the stream branch replaces NewData.
+            ' probe runs. Only the stream branch replaces NewData, and only for a stream.
             On Error Resume Next
             If NewDataLen = -1 Then NewDataLen = Len(NewData)
             If NewDataLen = -1 Then NewDataLen = Marshal.SizeOf(NewData)
             If NewDataLen = -1 Then NewDataLen = Marshal.SizeOf(NewData(0)) * (UBound(NewData) + 1)
             If NewDataLen = -1 Then NewDataLen = UBound(NewData)
-            If NewDataLen = -1 Then
+            If NewDataLen = -1 AndAlso TypeOf NewData Is UnmanagedMemoryStream Then
                 MemStream = CType(NewData, UnmanagedMemoryStream)
                 NewDataLen = CInt(MemStream.Length)
                 ReDim tempData(NewDataLen - 1)
@@ -289,9 +288,9 @@ Namespace TB.FileSystem
             If NewDataLen > -1 Then
                 ReDim pArray(NewDataLen - 1)
                 ' The data passes through an unmanaged buffer to end up in a Byte array of exactly
-                ' NewDataLen bytes.
+                ' NewDataLen bytes. The copy into it counts the elements of NewData.
                 pMem = Marshal.AllocCoTaskMem(NewDataLen)
-                Marshal.Copy(NewData, 0, pMem, NewDataLen)
+                Marshal.Copy(NewData, 0, pMem, NewData.Length)
                 Marshal.Copy(pMem, pArray, 0, NewDataLen)
                 Marshal.FreeCoTaskMem(pMem)
 
@@ -337,10 +336,15 @@ Namespace TB.FileSystem
                 Return True
             End If
 
-            fs = New FileStream(DateiName, FileMode.OpenOrCreate, FileAccess.Write)
-            bf = New BinaryFormatter()
-            bf.Serialize(fs, Data)
-            fs.Close()
+            ' FileMode.Create truncates an existing file, and the file is closed even when
+            ' Serialize throws.
+            fs = New FileStream(DateiName, FileMode.Create, FileAccess.Write)
+            Try
+                bf = New BinaryFormatter()
+                bf.Serialize(fs, Data)
+            Finally
+                fs.Close()
+            End Try
 
             Return True
         End Function

@@ -185,11 +185,12 @@ Public Module modMath
         If V2.Length < MaxLen Then MaxLen = V2.Length
         Dim i As Integer
         For i = 1 To MaxLen
-            ' Compares character codes with Asc. When the strings are equal, or one is a prefix of
-            ' the other, the result is False.
+            ' Compares character codes with Asc. Equal strings give False, and a string is larger
+            ' than its own prefix.
             If Asc(Mid(V1, i, 1)) > Asc(Mid(V2, i, 1)) Then Return True
-            If Asc(Mid(V1, i, 1)) < Asc(Mid(V2, i, 1)) Then Exit For
+            If Asc(Mid(V1, i, 1)) < Asc(Mid(V2, i, 1)) Then Return False
         Next
+        Return V1.Length > V2.Length
     End Function
 
     ''' <summary>
@@ -413,9 +414,10 @@ Public Module modMath
 
         Public Function GetLeftBaseRadianAngle() As Double
             Dim VH As Double = GetHeight()
-            Dim wR As Double = VH / m_leftLeg
-            ' Radians are rounded to two places. In the example above, Asin(4 / 5) gives 0.93.
-            Return System.Math.Round(System.Math.Asin(wR), 2)
+            ' The left leg's projection, d - q; it is negative where the left angle is obtuse.
+            Dim wR As Double = m_longBase - m_shortBase - GetRightSmallBase()
+            ' Radians are rounded to two places. In the example above, Atan2(4, 3) gives 0.93.
+            Return System.Math.Round(System.Math.Atan2(VH, wR), 2)
         End Function
 
         Public Function GetRightBaseRadianAngle() As Double
@@ -428,14 +430,13 @@ Public Module modMath
         End Function
 
         Public Function GetLeftBaseDegreeAngle() As Double
-            ' Converts the already rounded radians, so the example gives 53.29 degrees rather than
-            ' 53.13.
-            Dim x As Double = GetLeftBaseRadianAngle() * 180 / System.Math.PI
+            ' Converts the unrounded radians, so the example gives 53.13 degrees.
+            Dim x As Double = System.Math.Atan2(GetHeight(), m_longBase - m_shortBase - GetRightSmallBase()) * 180 / System.Math.PI
             Return System.Math.Round(x, 2)
         End Function
 
         Public Function GetRightBaseDegreeAngle() As Double
-            Dim x As Double = GetRightBaseRadianAngle() * 180 / System.Math.PI
+            Dim x As Double = System.Math.Acos(GetRightSmallBase() / m_rightLeg) * 180 / System.Math.PI
             Return System.Math.Round(x, 2)
         End Function
 

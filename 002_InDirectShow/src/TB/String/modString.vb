@@ -138,12 +138,11 @@ Namespace TB.String
 
             'nun die Endstelle des Eingabestrings ermitteln
 
-            EndPos = (StartPos + StartString.Length + 1)
+            EndPos = (StartPos + StartString.Length)
 
-            ' The end search starts one character past the start marker, so the character right
-            ' after StartString is never taken as EndString: "()x)" with "(" and ")" gives ")x".
-            ' The clamp keeps the search position inside the string when the start marker sits at
-            ' its end.
+            ' The end search starts right after the start marker, so adjacent markers give "":
+            ' "()x)" with "(" and ")" gives "". The clamp keeps the search position inside the
+            ' string when the start marker sits at its end.
             If EndPos > BaseString.Length - 1 Then EndPos = BaseString.Length - 1
 
             EndPos = BaseString.IndexOf(EndString, EndPos)
@@ -197,9 +196,8 @@ Namespace TB.String
         ''' <param name="Word">Umzuandelndes Wort</param>
         ''' <returns></returns>
         Public Function FirstLetterUpperCase(Word As String) As String
-            ' The format string appends a space, so "abc" becomes "Abc ". ToUpper uses the current
-            ' culture.
-            Return If(String.IsNullOrEmpty(Word), "", String.Format("{0}{1} ", Word(0).ToString().ToUpper(), Word.Substring(1)))
+            ' "abc" becomes "Abc". ToUpper uses the current culture.
+            Return If(String.IsNullOrEmpty(Word), "", String.Format("{0}{1}", Word(0).ToString().ToUpper(), Word.Substring(1)))
         End Function
 
         ''' <summary>
@@ -230,14 +228,16 @@ Namespace TB.String
         ''' <param name="OptionFlag">Flag für die Kodierungsart (1 = Zeichenverschiebung, 2 = Verschlüsselung, 0 = beide)</param>
         ''' <returns></returns>
         Public Function TB_Decode(Wort As String, Optional OptionFlag As Integer = 0) As String
-            ' Flag 1 reverses the +15 shift of TB_Encode and flag 2 reverses its encryption. Any
-            ' flag other than 0, 1 or 2 returns "".
+            ' Flag 1 reverses the +15 shift of TB_Encode and flag 2 reverses its encryption. Flag 0
+            ' decrypts first and then reverses the shift, the reverse of TB_Encode. Any flag other
+            ' than 0, 1 or 2 returns "".
             Dim l As Short
             Dim a As String
             Dim I As Integer
             Dim c As Char
 
             a = ""
+            If OptionFlag = 0 Then Wort = DecodeFromMD5(Wort)
             If OptionFlag = 0 Or OptionFlag = 1 Then
                 For I = 1 To Wort.Length
                     c = CChar(Mid(Wort, I, 1))
@@ -254,7 +254,7 @@ Namespace TB.String
                 Next I
             End If
 
-            If (OptionFlag = 0) Or (OptionFlag = 2) Then
+            If OptionFlag = 2 Then
 
                 ' Flag 2 skipped the shift loop, so the input itself is decrypted.
                 If OptionFlag = 2 Then a = Wort

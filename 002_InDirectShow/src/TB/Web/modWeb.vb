@@ -45,6 +45,7 @@ Public Module modWeb
             Loop
         Catch ex As Exception
             ' An empty string is returned only when navigation or polling throws.
+            c.Dispose()
             Return ""
         End Try
         ReadExternalUserName = c.DocumentText
@@ -176,15 +177,14 @@ Public Module modWeb
             Dim iMaxBuffer As Integer = 1024 ' 1K
             Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(Url)
             Dim response As System.Net.WebResponse = request.GetResponse()
-            ' Text is decoded as UTF-8 here but turned back into bytes with Encoding.Default, so
-            ' non-ASCII characters may not match the server's bytes.
+            ' Text is decoded as UTF-8 here and turned back into UTF-8 bytes below.
             Dim sr As New System.IO.StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
 
             Dim carray() As Char
             While sr.EndOfStream = False
-                carray = New Char(System.Math.Min(sr.Peek(), iMaxBuffer - 1)) {}
-                sr.Read(carray, 0, carray.Length)
-                list.AddRange(carray)
+                carray = New Char(iMaxBuffer - 1) {}
+                ' Only the characters that Read delivered are kept.
+                list.AddRange(carray.Take(sr.Read(carray, 0, carray.Length)))
             End While
 
             request = Nothing
@@ -195,7 +195,7 @@ Public Module modWeb
         End Try
         ' On failure the characters read so far are returned. This may be an empty array, never
         ' Nothing.
-        Return System.Text.Encoding.Default.GetBytes(list.ToArray)
+        Return System.Text.Encoding.UTF8.GetBytes(list.ToArray)
     End Function
 
 
