@@ -35,6 +35,13 @@ Public Class ClsDxTests
             Assert.Equal(960, v.Stride)
             Assert.True(v.ImageByteArray.Length >= 960 * 240)
             Assert.InRange(v.GrabTime, 0, 1000)
+
+            ' The host's exit request stops the grabbing.
+            v.ExitActive = True
+            Dim n As Integer
+            AddHandler dx.ImageArrayIsReady, Sub(id, size, bpp, stride) n += 1
+            PumpUntil(Function() False, 300)
+            Assert.Equal(0, n)
             v.Play = False
             Assert.Equal({True, False}, states)
         End Using

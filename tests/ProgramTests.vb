@@ -68,12 +68,15 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub START_WithoutCamera_SaysSo()
+    Public Sub START_WithoutCamera_SaysSo_AndLeavesTheInstalledLibraries()
         Dim f As Form1 = Open("")
+        Dim quartz As String = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\quartz.dll"
+        IO.File.WriteAllText(quartz, "the system's own")
         Dim said As List(Of String) = Answering(Sub() f.Button1.PerformClick())
 
         Assert.Contains("No capturing device found!", Assert.Single(said))
         Assert.False(VideoIn(f).Play)
+        Assert.Equal("the system's own", IO.File.ReadAllText(quartz))
         f.Close()
     End Sub
 

@@ -118,6 +118,31 @@ Public Class TBModuleTests
         Assert.Equal("Hallo 123", TBString.TB_Decode(TBString.TB_Encode("Hallo 123")))
     End Sub
 
+    ' modTB holds the same helpers for clsDx.
+    <Fact>
+    Public Sub ModTB_SortEncodeAndSave()
+        Dim ids As Integer() = {1, 2, 3}
+        In_DirectShow.modTB.BubbleSort(ids, New String() {"ab", "abc", "a"})
+        Assert.Equal({3, 1, 2}, ids)
+        Assert.Equal("Hallo 123", In_DirectShow.modTB.TB_Decode(In_DirectShow.modTB.TB_Encode("Hallo 123")))
+
+        Dim f As String = IO.Path.Combine(TempFolder(), "data.bin")
+        Dim bytes As Object = New Byte() {1, 2, 3, 4, 5}
+        Assert.True(In_DirectShow.modTB.SaveFile(f, bytes))
+        Assert.Equal(New Byte() {1, 2, 3, 4, 5}, IO.File.ReadAllBytes(f))
+        Dim ints As Object = New Integer() {1, 2, 3}
+        Assert.True(In_DirectShow.modTB.SaveFile(f, ints))
+        Assert.Equal(12, New IO.FileInfo(f).Length)
+        Dim list As Object = New List(Of Byte) From {1, 2}
+        Assert.False(In_DirectShow.modTB.SaveFile(f, list))
+        Assert.IsType(Of List(Of Byte))(list)
+
+        Assert.True(In_DirectShow.modTB.SaveFile2(f, CObj(New List(Of String) From {"a long first entry", "and a second"})))
+        Dim large As Long = New IO.FileInfo(f).Length
+        Assert.True(In_DirectShow.modTB.SaveFile2(f, CObj(New List(Of String) From {"x"})))
+        Assert.True(New IO.FileInfo(f).Length < large)
+    End Sub
+
     <Fact>
     Public Sub FileSystem_FileInUseAndFileNames()
         Dim d As String = TempFolder()

@@ -189,9 +189,9 @@ Imports TB_Interface.Imaging.modImaging
         Get
             SyncLock ImageSyncLockCurrentImage
                 ' Each call rebuilds the bitmap from the shared buffer as 24bpp, using the last
-                ' stored ImageSize.
+                ' stored ImageSize. Before the first frame the placeholder is returned.
                 If m_CurrentImage Is Nothing Then m_CurrentImage = GetEmptyImage(New Size(320, 240), "NO IMAGE")
-                m_CurrentImage = ArrayToImage(m_ImageBufferArray, m_ImageSize, Imaging.PixelFormat.Format24bppRgb)
+                If m_ImageBufferArray IsNot Nothing Then m_CurrentImage = ArrayToImage(m_ImageBufferArray, m_ImageSize, Imaging.PixelFormat.Format24bppRgb)
                 Return m_CurrentImage
             End SyncLock
         End Get
@@ -223,9 +223,9 @@ Imports TB_Interface.Imaging.modImaging
 
         foundDevices = False
 
-        ' Runs at most two passes. If the first pass finds nothing, the libraries are rewritten
-        ' and registered once. foundDevices is then forced True, so the second pass exits whether
-        ' or not it finds devices.
+        ' Runs at most two passes. If the first pass finds nothing, missing libraries are written
+        ' and registered once; installed ones are left as they are. foundDevices is then forced
+        ' True, so the second pass exits whether or not it finds devices.
         Do
             fc = New FSFWRAPLib.FilterCatEnumerator
             i = fc.Category(m_StringCategory)
@@ -240,7 +240,7 @@ Imports TB_Interface.Imaging.modImaging
                 Exit Do
             Else
                 foundDevices = True
-                CheckDlls(True)
+                CheckDlls(False)
             End If
         Loop
 
@@ -666,21 +666,17 @@ L0:
                     m_DxPinIn = definf
                     If m_DxPinIn.Direction = 0 Then
 
-                        ' -1 takes the first input pin of the grabber. Any other value must equal
-                        ' the pin's position in the grabber's pin list, the same index that was
-                        ' routed on the crossbar.
-                        If PinInputIndex = -1 OrElse PinInputIndex = j Then
-
-                            m_DxPinOut.Connect(m_DxPinIn)
-                            Debug.WriteLine("Device In: " & xinfCap.Name & " -> Device Out: " & m_DxFilterRegInfo.Name)
-                            Debug.WriteLine("Pin In: " & m_DxPinIn.Name & " -> Pin Out: " & m_DxPinOut.Name)
+                        ' The first input pin of the grabber takes the stream, whichever crossbar
+                        ' input was routed above.
+                        m_DxPinOut.Connect(m_DxPinIn)
+                        Debug.WriteLine("Device In: " & xinfCap.Name & " -> Device Out: " & m_DxFilterRegInfo.Name)
+                        Debug.WriteLine("Pin In: " & m_DxPinIn.Name & " -> Pin Out: " & m_DxPinOut.Name)
 
 
-                            found = True
-                            m_PinInputIndex = PinInputIndex
+                        found = True
+                        m_PinInputIndex = PinInputIndex
 
-                            Exit For
-                        End If
+                        Exit For
                     End If
 
                     Application.DoEvents()
@@ -745,7 +741,7 @@ L0:
         Dim retvar As String = ""
         retvar = ConnectToCamera(m_DeviceName, m_PinInputIndex, OptionEnum.ShowFormat)
 
-        If retvar = "" Then
+        If retvar <> "OK" Then
             Return False
         Else
             Return True
@@ -1072,7 +1068,7 @@ L0:
         End Get
 
         Set(ByVal value As Boolean)
-            m_ExitActive = False
+            m_ExitActive = value
         End Set
     End Property
 
@@ -1171,6 +1167,7 @@ L0:
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             DisconnectFromCamera()
+            TimerGrab.Dispose()
             Me.Finalize()
         End If
         Me.disposedValue = True
@@ -1219,6 +1216,7 @@ L0:
         Else
             m_FlipMemory = False
         End If
+        Return True
     End Function
 
     Public Property ClassAboutInfo As String Implements GlobalInterface.ClassAboutInfo

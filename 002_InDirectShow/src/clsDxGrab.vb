@@ -5,9 +5,11 @@ Partial Public Class clsDx
     ''' <summary>
     ''' Copies a new frame of the grabber into m_ImageBufferArray and sets its size, bits per pixel
     ''' and stride. The grabber gives the rows bottom-up, so with m_FlipMemory they are copied in
-    ''' reverse order and the picture stands upright. No frame or an error gives False.
+    ''' reverse order and the picture stands upright. No frame, an error or the host's exit request
+    ''' (ExitActive) gives False.
     ''' </summary>
     Private Function CreateBitmapArray(ByRef ImageSize As Size, ByRef BitsPerPixel As Integer, ByRef Stride As Integer) As Boolean
+        If m_ExitActive Then Return False
         SyncLock ImageSyncLockCurrentImage
             Try
                 Dim hDibBuf As CAPSTILLLib.IBitmapAccess = m_DxCapStill.CapToMem

@@ -95,6 +95,8 @@ Friend Module modTB
     Dim rect As New Drawing.Rectangle(0, 0, ObjSize.Width, ObjSize.Height)
     Dim lgb As New Drawing.Drawing2D.LinearGradientBrush(rect, Drawing.Color.FromArgb(Col1), Drawing.Color.FromArgb(Col2), Drawing.Drawing2D.LinearGradientMode.Vertical)
     g.FillRectangle(lgb, rect)
+    lgb.Dispose()
+    g.Dispose()
     Return bmp
   End Function
 
@@ -107,17 +109,17 @@ Friend Module modTB
   End Function
 
   ''' <summary>
-  ''' Compares character codes over the shorter length only. Returns True only where V1 has the
-  ''' first higher code. If one string is a prefix of the other, the result is False, for example
-  ''' "abc" against "ab".
+  ''' Compares character codes over the shorter length. Returns True where V1 has the first higher
+  ''' code, or where V2 is a prefix of V1, for example "abc" against "ab".
   ''' </summary>
   Friend Function IsLarger(V1 As String, V2 As String) As Boolean
     Dim Lenght As Int32 = V1.Length
     If V2.Length < Lenght Then Lenght = V2.Length
     For a As Int32 = 1 To Lenght
       If Asc(Mid(V1, a, 1)) > Asc(Mid(V2, a, 1)) Then Return True
-      If Asc(Mid(V1, a, 1)) < Asc(Mid(V2, a, 1)) Then Exit For
+      If Asc(Mid(V1, a, 1)) < Asc(Mid(V2, a, 1)) Then Return False
     Next
+    Return V1.Length > V2.Length
   End Function
 
   Friend Sub Swap(ByRef V1 As Object, ByRef V2 As Object)
@@ -238,6 +240,8 @@ Friend Module modTB
     Dim Code As Int16
     Dim i As Int32
     TB_Decode = ""
+    ' Flag 0 decrypts first and then reverses the shift, the reverse of TB_Encode.
+    If OptionFlag = 0 Then Wort = DecodeFromMD5(Wort)
     If OptionFlag = 0 Or OptionFlag = 1 Then
       For i = 1 To Wort.Length
         Buchstabe = CChar(Mid(Wort, i, 1))
@@ -248,7 +252,7 @@ Friend Module modTB
         TB_Decode &= Buchstabe
       Next
     End If
-    If OptionFlag = 0 Or OptionFlag = 2 Then
+    If OptionFlag = 2 Then
       If OptionFlag = 2 Then TB_Decode = Wort
       TB_Decode = DecodeFromMD5(TB_Decode)
     End If
@@ -357,9 +361,9 @@ Friend Module modTB
     ' tried. The first probe that succeeds decides the size.
     If DataSize = -1 Then DataSize = Len(NewData) 'Total Length
     If DataSize = -1 Then DataSize = Marshal.SizeOf(NewData) 'Structure
-    If DataSize = -1 Then DataSize = Marshal.SizeOf(NewData(0)) * UBound(NewData) 'Array
+    If DataSize = -1 Then DataSize = Marshal.SizeOf(NewData(0)) * (UBound(NewData) + 1) 'Array
     If DataSize = -1 Then DataSize = UBound(NewData) 'Byte-Array
-    If DataSize = -1 Then 'UnmanagedMemoryStream
+    If DataSize = -1 AndAlso TypeOf NewData Is UnmanagedMemoryStream Then 'UnmanagedMemoryStream
       Dim umem As UnmanagedMemoryStream = CType(NewData, UnmanagedMemoryStream)
       DataSize = CInt(umem.Length)
       Dim DataArray(DataSize - 1) As Byte
@@ -374,14 +378,16 @@ Friend Module modTB
     If DataSize > -1 Then
       Dim Source(DataSize - 1) As Byte
       Pointer = Marshal.AllocCoTaskMem(DataSize) 'Get Pointer of unmanaged memory
-      Marshal.Copy(NewData, 0, Pointer, DataSize) 'Structure to IntPtr
+      Marshal.Copy(NewData, 0, Pointer, NewData.Length) 'Structure to IntPtr, counted in elements
 
       Marshal.Copy(Pointer, Source, 0, DataSize) 'Copy Bytes to byteArray
+      Marshal.FreeCoTaskMem(Pointer)
       Dim fs As FileStream = New FileStream(DateiName, FileMode.Create)
       Dim bw As BinaryWriter = New BinaryWriter(fs)
       bw.Write(Source)
       bw.Close()
       fs.Close()
+      Return True
     End If
   End Function
 
@@ -396,10 +402,13 @@ Friend Module modTB
     If Data Is Nothing Then
       Kill(DateiName) 'Datei löschen
     Else
-      Dim fileToSave As System.IO.FileStream = New System.IO.FileStream(DateiName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
-      Dim binaryFormatter As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
-      binaryFormatter.Serialize(fileToSave, Data)
-      fileToSave.Close()
+      Dim fileToSave As System.IO.FileStream = New System.IO.FileStream(DateiName, IO.FileMode.Create, IO.FileAccess.Write)
+      Try
+        Dim binaryFormatter As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+        binaryFormatter.Serialize(fileToSave, Data)
+      Finally
+        fileToSave.Close()
+      End Try
     End If
     Return True
   End Function
