@@ -1,4 +1,5 @@
 Imports System.Drawing.Imaging
+Imports System.Runtime.CompilerServices
 Imports Xunit
 Imports TB_Interface
 Imports TB_Interface.clsInterfaces
@@ -25,6 +26,13 @@ Public Class InterfaceTests
         Assert.InRange(sw.ElapsedMilliseconds, 1500, 4500)
         Assert.Contains("OK (2s)", texts)
         Assert.Contains("OK (1s)", texts)
+
+        ' A message without auto-hide ends the countdown of the one before.
+        m.ShowMessage("Hello", 1)
+        PumpUntil(Function() ok.Text <> "OK")
+        m.ShowMessage("Stay", 0)
+        Assert.False(PumpUntil(Function() Not m.Visible, 2500))
+        Assert.Equal("OK", ok.Text)
         m.Dispose()
     End Sub
 
@@ -79,6 +87,38 @@ Public Class InterfaceTests
             For x As Integer = 0 To 4
                 Assert.Equal(b.GetPixel(x, y), back.GetPixel(x, y))
             Next
+        Next
+    End Sub
+
+    ' A frame and the bitmap that shares it, kept in fields as the grabber keeps its buffer.
+    Private m_Frame As Byte()
+    Private m_Shared As Bitmap
+
+    <MethodImpl(MethodImplOptions.NoInlining)>
+    Private Sub ShareFrame()
+        m_Frame = New Byte(63) {}
+        For i As Integer = 0 To 63 Step 4
+            m_Frame(i + 2) = 200
+            m_Frame(i + 3) = 255
+        Next
+        m_Shared = ArrayToBitmapData(m_Frame, New Size(4, 4), PixelFormat.Format32bppArgb, 16, False)
+    End Sub
+
+    ' A collection moves young objects; the allocations after it reuse their old place.
+    <MethodImpl(MethodImplOptions.NoInlining)>
+    Private Shared Sub CollectAndAllocate()
+        GC.Collect(0)
+        For k As Integer = 1 To 100000
+            Enumerable.Repeat(CByte(77), 64).ToArray()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Imaging_SharedBitmap_KeepsItsPixelsWhileTheCollectorRuns()
+        For round As Integer = 1 To 20
+            ShareFrame()
+            CollectAndAllocate()
+            Assert.Equal(Color.FromArgb(255, 200, 0, 0).ToArgb(), m_Shared.GetPixel(3, 3).ToArgb())
         Next
     End Sub
 

@@ -24,6 +24,10 @@ Public Class frmMessageBox
             If AutoUnvisibleSeconds > -1 Then TimerUnvisible.Enabled = True
             btnOK.Text = "OK"
 
+        Else
+            ' Without auto-hide the countdown of an earlier message stops.
+            TimerUnvisible.Enabled = False
+            btnOK.Text = "OK"
         End If
 
         Me.Show()

@@ -112,7 +112,7 @@ Public Module modImaging
             .UnlockBits(BmData)
         End With
 
-        If Not bmTemp Is Nothing Then bmTemp = Nothing
+        If Not bmTemp Is Nothing Then bmTemp.Dispose()
 
         Return ArrSrc
     End Function
@@ -142,10 +142,23 @@ Public Module modImaging
         hArrSrc = GCHandle.Alloc(ArrSrc, GCHandleType.Pinned)
         Dim ptrArrSrc As IntPtr = hArrSrc.AddrOfPinnedObject()
         bmDst = New Bitmap(ImageSize.Width, ImageSize.Height, Stride, SourceArrayPixelFormat, ptrArrSrc)
-        hArrSrc.Free()
+        ' The bitmap reads the array in place, so the array stays pinned while the bitmap lives.
+        bmDst.Tag = New ArrayPin With {.Handle = hArrSrc}
 
         ArrayToBitmapData = bmDst
     End Function
+
+    ''' <summary>
+    ''' Held in the Tag of a bitmap that shares an array; frees the array's pin once the bitmap is
+    ''' collected.
+    ''' </summary>
+    Private Class ArrayPin
+        Public Handle As GCHandle
+
+        Protected Overrides Sub Finalize()
+            Handle.Free()
+        End Sub
+    End Class
 
     ''' <summary>
     ''' Convert from  byte array to bme\(bitmap)
