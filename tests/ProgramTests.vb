@@ -63,7 +63,10 @@ Public Class ProgramTests
         Assert.Equal({"Webcam", "TV Card"}, f.ComboBox1.Items.Cast(Of String)())
         Assert.Equal("Webcam", Field(VideoIn(f), "m_DeviceName"))
         Assert.Equal(New Size(320, 240), f.PictureBox1.Image.Size)
+        Dim first As Image = f.PictureBox1.Image
         Assert.True(NextFrame(f))
+        ' The picture that a new frame replaces is released.
+        Assert.Throws(Of ArgumentException)(Function() first.Width)
         f.Close()
     End Sub
 

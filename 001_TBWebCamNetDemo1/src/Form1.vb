@@ -32,8 +32,11 @@ Public Class Form1
         mPf = PixelFormatInBytes(CInt(BitsPerPixel / 8))
 
         ' The picture gets a copy of the frame, whose rows are padded like the frame's: GDI+ under
-        ' Mono draws no 24-bit bitmap that only wraps the frame buffer.
+        ' Mono draws no 24-bit bitmap that only wraps the frame buffer. The copy it replaces is
+        ' released.
+        Dim shown As Image = PictureBox1.Image
         PictureBox1.Image = ArrayToBitmapData(VideoIn.ImageByteArray, ImageSize, mPf, Stride, True)
+        If shown IsNot Nothing Then shown.Dispose()
 
     End Sub
 
