@@ -439,7 +439,7 @@ L0:
 
 
     ''' <summary>
-    ''' Copies Height*Width*bytes-per-pixel bytes in one block. For 320x240 at 24bpp that is 230,400
+    ''' Copies Height rows of Width*bytes-per-pixel bytes. For 320x240 at 24bpp that is 230,400
     ''' bytes. A shorter source leaves the bitmap blank, and a Nothing source returns Nothing.
     ''' </summary>
     Private Function ArrayToImage(ByVal ArrSrc As Byte(), ByVal ImageSize As Size, ByVal PixelFormat As Imaging.PixelFormat) As Bitmap
@@ -464,10 +464,16 @@ L0:
 
         pbmd = RetBmp.LockBits(New Rectangle(0, 0, ImageSize.Width, ImageSize.Height), Imaging.ImageLockMode.WriteOnly, PixelFormat)
 
-        Length = ImageSize.Height * ImageSize.Width * Pixels
+        ' Rows of the source are padded to four bytes, as a DIB's are, and go one by one to the
+        ' bitmap's own stride.
+        Dim RowLength As Integer = ImageSize.Width * Pixels
+        Dim SrcStride As Integer = (RowLength + 3) And Not 3
+        Length = ImageSize.Height * SrcStride
 
         If ArrSrc.Length >= Length Then
-            Marshal.Copy(ArrSrc, 0, pbmd.Scan0, Length)
+            For y As Integer = 0 To ImageSize.Height - 1
+                Marshal.Copy(ArrSrc, y * SrcStride, pbmd.Scan0 + y * pbmd.Stride, RowLength)
+            Next
         End If
 
         RetBmp.UnlockBits(pbmd)
