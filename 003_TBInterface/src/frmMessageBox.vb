@@ -38,6 +38,8 @@ Public Class frmMessageBox
 
     Overloads Sub ShowPicture(ByVal Img As Image)
 
+        ' The picture shown before is released.
+        If pic.Image IsNot Nothing AndAlso pic.Image IsNot Img Then pic.Image.Dispose()
         pic.Image = Img
         Me.Height = 180 + pic.Image.Height
         pic.Left = CInt((Me.Width - pic.Width) / 2)
@@ -51,7 +53,10 @@ Public Class frmMessageBox
 
         Dim f As New FileInfo(FileName)
         If Not f.Exists Then Exit Sub
-        ShowPicture(New System.Drawing.Bitmap(f.FullName))
+        ' A copy is shown, so the file is not kept locked.
+        Using Bmp As New System.Drawing.Bitmap(f.FullName)
+            ShowPicture(New System.Drawing.Bitmap(Bmp))
+        End Using
 
     End Sub
 
