@@ -107,7 +107,7 @@ Public Class Form1
     End Sub
 
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
-        ' Any error while switching cameras is swallowed; Finally always restores the cursor.
+        ' An error while switching to a selected camera is shown; Finally always restores the cursor.
         Try
             'Change the cursor icon
             Cursor.Current = Cursors.WaitCursor
@@ -121,7 +121,8 @@ Public Class Form1
             'Start capturing with the new camera
             VideoIn.Play = True
         Catch ex As Exception
-
+            ' Clearing the list on START comes here too, with no camera selected, and says nothing.
+            If ComboBox1.SelectedItem IsNot Nothing Then MessageBox.Show(ex.Message)
         Finally
             'Restore the cursor icon
             Cursor.Current = Cursors.Default
