@@ -467,7 +467,7 @@ L0:
         ' Rows of the source are padded to four bytes, as a DIB's are, and go one by one to the
         ' bitmap's own stride.
         Dim RowLength As Integer = ImageSize.Width * Pixels
-        Dim SrcStride As Integer = (RowLength + 3) And Not 3
+        Dim SrcStride As Integer = GetScanline(ImageSize, PixelFormat)
         Length = ImageSize.Height * SrcStride
 
         If ArrSrc.Length >= Length Then
