@@ -231,7 +231,7 @@ Friend Module modTB
     If OptionFlag = 0 Or OptionFlag = 2 Then
       ' With flag 2 the shift loop was skipped, so the unshifted input is encrypted.
       If OptionFlag = 2 Then TB_Encode = Wort
-      TB_Encode = EncodeToMD5(TB_Encode)
+      TB_Encode = EncryptWithMD5Key(TB_Encode)
     End If
   End Function
 
@@ -241,7 +241,7 @@ Friend Module modTB
     Dim i As Int32
     TB_Decode = ""
     ' Flag 0 decrypts first and then reverses the shift, the reverse of TB_Encode.
-    If OptionFlag = 0 Then Wort = DecodeFromMD5(Wort)
+    If OptionFlag = 0 Then Wort = DecryptWithMD5Key(Wort)
     If OptionFlag = 0 Or OptionFlag = 1 Then
       For i = 1 To Wort.Length
         Buchstabe = CChar(Mid(Wort, i, 1))
@@ -254,26 +254,26 @@ Friend Module modTB
     End If
     If OptionFlag = 2 Then
       If OptionFlag = 2 Then TB_Decode = Wort
-      TB_Decode = DecodeFromMD5(TB_Decode)
+      TB_Decode = DecryptWithMD5Key(TB_Decode)
     End If
   End Function
 
-  Private Function EncodeToMD5(Wort As String) As String
+  Private Function EncryptWithMD5Key(Wort As String) As String
     Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
     Dim SchlüsselWort As String = "PLACEHOLDER_SECRET_KEY"
-    Dim cryptID As New System.Security.Cryptography.RijndaelManaged
+    Dim rijndael As New System.Security.Cryptography.RijndaelManaged
     Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider
     Dim btKey() As Byte = md5.ComputeHash(encoding.GetBytes(SchlüsselWort))
     md5.Clear()
-    cryptID.Key = btKey
-    cryptID.GenerateIV()
-    Dim btIV() As Byte = cryptID.IV
+    rijndael.Key = btKey
+    rijndael.GenerateIV()
+    Dim btIV() As Byte = rijndael.IV
     Dim msEncrypt As New System.IO.MemoryStream
     ' The random IV is stored in front of the ciphertext so the decoder can read it back. A fresh
     ' IV on every call means the same input gives a different Base64 result each time.
     msEncrypt.Write(btIV, 0, btIV.Length)
     Dim csStream As New System.Security.Cryptography.CryptoStream(msEncrypt, _
-                        cryptID.CreateEncryptor(), _
+                        rijndael.CreateEncryptor(), _
                         Security.Cryptography.CryptoStreamMode.Write)
     Dim btUnEncrypt() As Byte = encoding.GetBytes(Wort)
     csStream.Write(btUnEncrypt, 0, btUnEncrypt.Length)
@@ -281,14 +281,14 @@ Friend Module modTB
     Dim btEncrypt() As Byte = msEncrypt.ToArray
     Dim strEncrypt As String = Convert.ToBase64String(btEncrypt)
     csStream.Close()
-    cryptID.Clear()
+    rijndael.Clear()
     Return strEncrypt
   End Function
 
-  Private Function DecodeFromMD5(Wort As String) As String
+  Private Function DecryptWithMD5Key(Wort As String) As String
     Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
     Dim SchlüsselWort As String = "PLACEHOLDER_SECRET_KEY"
-    Dim cryptID As New System.Security.Cryptography.RijndaelManaged
+    Dim rijndael As New System.Security.Cryptography.RijndaelManaged
     Dim ergebnis As String
     Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider
     Dim btKey() As Byte = md5.ComputeHash(encoding.GetBytes(SchlüsselWort))
@@ -296,20 +296,20 @@ Friend Module modTB
     Dim btMerk() As Byte = Convert.FromBase64String(Wort)
     Dim msEncrypt As New System.IO.MemoryStream(btMerk)
     Dim btIV(15) As Byte
-    ' The first 16 bytes of the decoded data are the IV that EncodeToMD5 wrote ahead of the
+    ' The first 16 bytes of the decoded data are the IV that EncryptWithMD5Key wrote ahead of the
     ' ciphertext. The key is the MD5 hash of the same key word, so both sides derive the same
     ' 16-byte key.
-    msEncrypt.Read(btIV, 0, 16)
-    cryptID.IV = btIV
-    cryptID.Key = btKey
-    Dim csStream As New System.Security.Cryptography.CryptoStream(msEncrypt, cryptID.CreateDecryptor(), Security.Cryptography.CryptoStreamMode.Read)
+    msEncrypt.Read(btIV, 0, btIV.Length)
+    rijndael.IV = btIV
+    rijndael.Key = btKey
+    Dim csStream As New System.Security.Cryptography.CryptoStream(msEncrypt, rijndael.CreateDecryptor(), Security.Cryptography.CryptoStreamMode.Read)
     ' With the default padding the plaintext is never longer than the ciphertext, so this buffer
     ' is large enough. Only the returned byte count is decoded.
-    Dim btEncrypt(CInt(msEncrypt.Length) - 16) As Byte
+    Dim btEncrypt(CInt(msEncrypt.Length) - btIV.Length) As Byte
     Dim len As Int32 = csStream.Read(btEncrypt, 0, btEncrypt.Length)
     ergebnis = encoding.GetString(btEncrypt, 0, len)
     csStream.Close()
-    cryptID.Clear()
+    rijndael.Clear()
     Return ergebnis
   End Function
 #End Region

@@ -237,7 +237,7 @@ Namespace TB.String
             Dim c As Char
 
             a = ""
-            If OptionFlag = 0 Then Wort = DecodeFromMD5(Wort)
+            If OptionFlag = 0 Then Wort = DecryptWithMD5Key(Wort)
             If OptionFlag = 0 Or OptionFlag = 1 Then
                 For I = 1 To Wort.Length
                     c = CChar(Mid(Wort, I, 1))
@@ -261,7 +261,7 @@ Namespace TB.String
 
                 ' Input that is not Base64 throws FormatException. A wrong key or altered data
                 ' usually throws CryptographicException from the padding check.
-                a = DecodeFromMD5(a)
+                a = DecryptWithMD5Key(a)
 
             End If
 
@@ -275,13 +275,13 @@ Namespace TB.String
         ''' encrypt differently. A 5-byte message gives 16 + 16 = 32 bytes, which is 44 Base64
         ''' characters.
         ''' </summary>
-        Private Function EncodeToMD5(Wort As String) As String
+        Private Function EncryptWithMD5Key(Wort As String) As String
 
 
-            ' The key text and its derivation must match DecodeFromMD5 exactly, or decryption
+            ' The key text and its derivation must match DecryptWithMD5Key exactly, or decryption
             ' fails.
             Dim key As String = "YOUR_ENCRYPTION_KEY"
-            Dim tripleDES As New System.Security.Cryptography.RijndaelManaged()
+            Dim rijndael As New System.Security.Cryptography.RijndaelManaged()
 
             ' Schlüssel aus dem MD5-Hash des Kennworts erzeugen
             Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider()
@@ -290,25 +290,25 @@ Namespace TB.String
             md5.Clear()
 
 
-            tripleDES.Key = keyBytes
+            rijndael.Key = keyBytes
             ' The IV must be generated before it is read, so the stored IV is the one the
             ' encryptor uses.
-            tripleDES.GenerateIV()
+            rijndael.GenerateIV()
 
             ' Set the initialization vector.
-            Dim ivBytes As Byte() = tripleDES.IV
+            Dim ivBytes As Byte() = rijndael.IV
 
             ' Create a memory stream to write the initialization vector.
             ' Due to the the fact that it is the first 16 bytes in the
             ' encrypted text.
             Dim memoryStream As New System.IO.MemoryStream()
-            ' The IV is written first. DecodeFromMD5 reads exactly these 16 bytes back before
+            ' The IV is written first. DecryptWithMD5Key reads exactly these 16 bytes back before
             ' decrypting.
             memoryStream.Write(ivBytes, 0, ivBytes.Length)
 
             ' Create a CryptoStream, pass it the MemoryStream and the encryptor and
             ' set it to write.
-            Dim cryptStream As New System.Security.Cryptography.CryptoStream(memoryStream, tripleDES.CreateEncryptor(), System.Security.Cryptography.CryptoStreamMode.Write)
+            Dim cryptStream As New System.Security.Cryptography.CryptoStream(memoryStream, rijndael.CreateEncryptor(), System.Security.Cryptography.CryptoStreamMode.Write)
             ' Put cleartext Message into an array so it can be sent to the
             ' CryptoStream.
 
@@ -328,7 +328,7 @@ Namespace TB.String
             ' Close the CryptStream and the MemoryStream.
             cryptStream.Close()
             ' Clear releases the key material held by the provider.
-            tripleDES.Clear()
+            rijndael.Clear()
 
             ' Convert the encrypted Byte array into string
             Return EncryptedString
@@ -336,22 +336,22 @@ Namespace TB.String
         End Function
 
         ''' <summary>
-        ''' Expects the Base64 layout produced by EncodeToMD5: 16 IV bytes, then the ciphertext.
+        ''' Expects the Base64 layout produced by EncryptWithMD5Key: 16 IV bytes, then the ciphertext.
         ''' </summary>
-        Private Function DecodeFromMD5(Wort As String) As String
+        Private Function DecryptWithMD5Key(Wort As String) As String
 
 
             Dim key As String = "YOUR_ENCRYPTION_KEY"
-            Dim tripleDES As New System.Security.Cryptography.RijndaelManaged()
+            Dim rijndael As New System.Security.Cryptography.RijndaelManaged()
 
 
-            ' This must equal the IV length written by EncodeToMD5, which is the 128-bit block
+            ' This must equal the IV length written by EncryptWithMD5Key, which is the 128-bit block
             ' size.
             Dim ivBytesLength As Integer = 16
 
             ' Create a new MD5CryptoServiceProvider object to generate hashes.
             Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider()
-            ' This is the same derivation as in EncodeToMD5, so any change must be made in both.
+            ' This is the same derivation as in EncryptWithMD5Key, so any change must be made in both.
             Dim keyBytes As Byte() = md5.ComputeHash(System.Text.Encoding.UTF8.GetBytes(key))
 
             ' Release any resources held by the MD5CryptoServiceProvider
@@ -366,19 +366,19 @@ Namespace TB.String
 
             ' Create an array to hold the initialization vector that is written to
             ' the start of the encrypted data stream.
-            Dim ivBytes As Byte() = New Byte(15) {}
+            Dim ivBytes As Byte() = New Byte(ivBytesLength - 1) {}
 
             ' Read the initialization vector from the encrypted stream.
             memoryStream.Read(ivBytes, 0, ivBytesLength)
 
             ' Set the initialization vector.
-            tripleDES.IV = ivBytes
+            rijndael.IV = ivBytes
 
             ' Set the secret key.
-            tripleDES.Key = keyBytes
+            rijndael.Key = keyBytes
 
             ' Create the CryptoStream used to decrypt the data.
-            Dim cryptStream As New System.Security.Cryptography.CryptoStream(memoryStream, tripleDES.CreateDecryptor(), System.Security.Cryptography.CryptoStreamMode.Read)
+            Dim cryptStream As New System.Security.Cryptography.CryptoStream(memoryStream, rijndael.CreateDecryptor(), System.Security.Cryptography.CryptoStreamMode.Read)
 
             ' Create an Byte array to temporarily hold the decrypted data.
             Dim tempBytes As Byte() = New Byte(CInt(memoryStream.Length - ivBytesLength)) {}
@@ -392,7 +392,7 @@ Namespace TB.String
 
             ' Close the CryptStream and MemoryStream.
             cryptStream.Close()
-            tripleDES.Clear()
+            rijndael.Clear()
 
 
             Return Result
@@ -464,7 +464,7 @@ Namespace TB.String
                 ' Flag 2 skips the shift, so the original text is encrypted.
                 If OptionFlag = 2 Then a = Wort
 
-                a = EncodeToMD5(a)
+                a = EncryptWithMD5Key(a)
 
             End If
 
