@@ -48,7 +48,7 @@ Public Module modImaging
                 'Stretch image with preset quality
                 g.DrawImage(SrcBm, rDst, rSrc, GraphicsUnit.Pixel)
             Finally
-                If Not g Is Nothing Then CType(g, IDisposable).Dispose()
+                If Not g Is Nothing Then g.Dispose()
             End Try
             CreateReScaledImage = bmDst
         End If
@@ -75,7 +75,7 @@ Public Module modImaging
         Dim ArrSrc() As Byte = Nothing
         Dim bmTemp As Bitmap = Nothing 'working bitmap, used if convertion is needed
         Dim BmData As BitmapData
-        Dim BytesInPixel, ScanlinePadded, BufferSize As Integer
+        Dim BytesInPixel, BufferSize As Integer
         If bmSrc Is Nothing Then Return ArrSrc
         Dim ImageSize As Size = bmSrc.Size
 
@@ -92,7 +92,7 @@ Public Module modImaging
             Try
                 g.DrawImage(bmSrc, 0, 0)
             Finally
-                If Not g Is Nothing Then CType(g, IDisposable).Dispose()
+                If Not g Is Nothing Then g.Dispose()
             End Try
             ' Only the local parameter is redirected. The caller's bitmap is not changed.
             bmSrc = bmTemp
@@ -237,7 +237,7 @@ Public Module modImaging
             g.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
             g.DrawImage(bm, 0, 0)
         Finally
-            If Not g Is Nothing Then CType(g, IDisposable).Dispose()
+            If Not g Is Nothing Then g.Dispose()
         End Try
         bm = bmDst
     End Sub
@@ -247,8 +247,7 @@ Public Module modImaging
         Dim mStream As New System.IO.MemoryStream
         Bm.Save(mStream, ImageFormat)
 
-        Dim ArrImage As Byte() = mStream.ToArray()
-        Return ArrImage
+        Return mStream.ToArray()
 
     End Function
 
