@@ -19,9 +19,8 @@ Namespace TB.CopyMemory
             ' "abcdefghij" uses "abcdefgh".
             Dim encoding As Encoding = New ASCIIEncoding()
             Dim bArr As Byte() = encoding.GetBytes(InString)
-            Dim outobj As [Object] = ByteToStruct(bArr, InType)
 
-            Return outobj
+            Return ByteToStruct(bArr, InType)
         End Function
 
         ''' <summary>

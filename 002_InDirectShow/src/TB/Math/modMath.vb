@@ -106,10 +106,9 @@ Public Module modMath
         ' Radius along +Y and 90° along +X; this is not the angle GetAngle returns.
         Alpha *= PI / 180
 
-        Dim ySin As Single = Sin(Alpha) * Radius
-        Dim xCos As Single = Cos(Alpha) * Radius
-        Dim y As New PointF(ptFrom.X + ySin, ptFrom.Y + xCos)
-        Return y
+        Dim xSin As Single = Sin(Alpha) * Radius
+        Dim yCos As Single = Cos(Alpha) * Radius
+        Return New PointF(ptFrom.X + xSin, ptFrom.Y + yCos)
     End Function
 
 #End Region
@@ -395,21 +394,18 @@ Public Module modMath
             ' legs share the height, so R² - q² = L² - (d - q)², giving q = (R² - L² + d²) / (2d).
             ' Example: bases 10 and 4, legs 5 and 5 give d = 6 and q = 3. Equal bases make d zero
             ' and the result infinite or NaN.
-            Dim BsRight As Double = (((m_rightLeg ^ 2) - (m_leftLeg ^ 2) + (m_longBase ^ 2) + (m_shortBase ^ 2) - (2 * m_shortBase * m_longBase)) / (2 * (m_longBase - m_shortBase)))
-            Return BsRight
+            Return (((m_rightLeg ^ 2) - (m_leftLeg ^ 2) + (m_longBase ^ 2) + (m_shortBase ^ 2) - (2 * m_shortBase * m_longBase)) / (2 * (m_longBase - m_shortBase)))
         End Function
 
         Public Function GetHeight() As Double
             Dim BsRight As Double = GetRightSmallBase()
             ' In the example above, the height is Sqrt(25 - 9) = 4.
-            Dim VH As Double = System.Math.Sqrt((m_rightLeg ^ 2) - (BsRight ^ 2))
-            Return VH
+            Return System.Math.Sqrt((m_rightLeg ^ 2) - (BsRight ^ 2))
         End Function
 
         Public Function GetSquare() As Double
             ' In the example above, the area is 4 * (10 + 4) / 2 = 28.
-            Dim quadr As Double = ((GetHeight() * (m_longBase + m_shortBase)) / 2)
-            Return quadr
+            Return ((GetHeight() * (m_longBase + m_shortBase)) / 2)
         End Function
 
         Public Function GetLeftBaseRadianAngle() As Double

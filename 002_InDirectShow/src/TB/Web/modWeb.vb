@@ -64,8 +64,7 @@ Public Module modWeb
         Dim d As Byte() = ReadFileFromFtp(Url, UserName, Password)
         ' A failed download gives an empty string rather than Nothing.
         If d Is Nothing Then Return ""
-        Dim newstring As String = enc.GetString(d)
-        Return newstring
+        Return enc.GetString(d)
     End Function
 
     Public Function ReadFileFromFtp(ByVal Url As String, ByVal UserName As String, ByVal Password As String) As Byte()
