@@ -104,7 +104,7 @@ Friend Module modTB
   ''' The trailing backslash lets callers append a file name directly.
   ''' </summary>
   Friend Function AppPath() As String
-    AppPath = Application.StartupPath.Substring(0)
+    AppPath = Application.StartupPath
     If Right(AppPath, 1) <> "\" Then AppPath &= "\"
   End Function
 
@@ -253,7 +253,7 @@ Friend Module modTB
       Next
     End If
     If OptionFlag = 2 Then
-      If OptionFlag = 2 Then TB_Decode = Wort
+      TB_Decode = Wort
       TB_Decode = DecryptWithMD5Key(TB_Decode)
     End If
   End Function
@@ -370,7 +370,6 @@ Friend Module modTB
       umem.Read(DataArray, 0, DataSize)
       ' NewData is ByRef, so the caller's variable now holds this byte array instead of the
       ' stream.
-      NewData = Nothing
       NewData = DataArray
     End If
     On Error GoTo 0

@@ -13,7 +13,7 @@ Public Module modControls
 
     ' Designer controls declared WithEvents are properties in VB, so a case-insensitive property
     ' lookup reaches them. Returns Nothing if no property matches or its value is not a Control.
-    CurrentProperty = BaseForm.GetType.GetProperty(Name, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+    CurrentProperty = BaseForm.GetType.GetProperty(Name, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
     If Not CurrentProperty Is Nothing Then
       Dim CurrentControl As Object = CurrentProperty.GetValue(BaseForm, Nothing)
       If TypeOf CurrentControl Is Windows.Forms.Control Then

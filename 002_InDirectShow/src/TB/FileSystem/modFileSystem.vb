@@ -40,7 +40,7 @@ Namespace TB.FileSystem
             ' Only Nothing triggers the default, which is the name without extension ("clip.avi"
             ' gives "clip"). An empty Title is used as given.
             If Title Is Nothing Then _
-                Title = fiSrcFile.Name.Substring(0, fiSrcFile.Name.Substring(0).Length - fiSrcFile.Extension.Length)
+                Title = fiSrcFile.Name.Substring(0, fiSrcFile.Name.Length - fiSrcFile.Extension.Length)
 
             Try
                 ' Late-bound COM calls on Object need Option Strict Off in this file.
@@ -279,7 +279,6 @@ Namespace TB.FileSystem
                 NewDataLen = CInt(MemStream.Length)
                 ReDim tempData(NewDataLen - 1)
                 MemStream.Read(tempData, 0, NewDataLen)
-                NewData = Nothing
                 NewData = tempData
             End If
             ' From here on, errors propagate as exceptions instead of returning False.

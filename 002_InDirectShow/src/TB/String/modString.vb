@@ -257,7 +257,7 @@ Namespace TB.String
             If OptionFlag = 2 Then
 
                 ' Flag 2 skipped the shift loop, so the input itself is decrypted.
-                If OptionFlag = 2 Then a = Wort
+                a = Wort
 
                 ' Input that is not Base64 throws FormatException. A wrong key or altered data
                 ' usually throws CryptographicException from the padding check.

@@ -16,7 +16,7 @@ Namespace TB.System
         '-------------------------------------------------------------------------------------------
         Public Function AppPath() As String
             Dim strAPPPath As String
-            strAPPPath = Global.System.Windows.Forms.Application.StartupPath.Substring(0)
+            strAPPPath = Global.System.Windows.Forms.Application.StartupPath
             ' Append the backslash only when it is missing, so a root path stays single:
             ' "C:\Tools" becomes "C:\Tools\", while "C:\" is returned unchanged.
             If Right(strAPPPath, 1) <> "\" Then
