@@ -307,10 +307,9 @@ L0:
         Set(ByVal Value As Boolean)
             ' Exit if we've already setup this value
             If m_Play = Value Then Return
-            Dim v As Boolean = Value
 
             'Start the video clips
-            If v Then
+            If Value Then
                 m_Play = True
                 ' Clears the reentrancy guard for the current thread, so a guard left set does not
                 ' block the first tick after a restart.
@@ -318,7 +317,7 @@ L0:
             End If
 
             'Stop the camera output
-            If Not v Then
+            If Not Value Then
                 m_Play = False
             End If
             RefreshPreviewRate()

@@ -503,22 +503,22 @@ Friend Module modTB
 
   Private Function StructToByte(Struct As Object) As Byte()
     Dim iLen As Int32 = Marshal.SizeOf(Struct)
-    Dim hwnd_activate_input As IntPtr = Marshal.AllocHGlobal(iLen)
+    Dim PtrBuffer As IntPtr = Marshal.AllocHGlobal(iLen)
     ' fDeleteOld is False because the buffer was just allocated and holds no structure yet.
-    Marshal.StructureToPtr(Struct, hwnd_activate_input, False)
+    Marshal.StructureToPtr(Struct, PtrBuffer, False)
     Dim result As Byte() = New Byte(iLen - 1) {}
-    Marshal.Copy(hwnd_activate_input, result, 0, iLen)
-    Marshal.FreeHGlobal(hwnd_activate_input)
+    Marshal.Copy(PtrBuffer, result, 0, iLen)
+    Marshal.FreeHGlobal(PtrBuffer)
     Return result
   End Function
 
   Private Function ByteToStruct(btData As Byte(), StructureType As Type, Optional ibyteIndex As Int32 = 0) As Object
     Dim iLen As Int32 = Marshal.SizeOf(StructureType)
     If iLen > btData.Length Then Return Nothing
-    Dim hwnd_activate_input As IntPtr = Marshal.AllocHGlobal(iLen)
-    Marshal.Copy(btData, ibyteIndex, hwnd_activate_input, iLen)
-    Dim result As Object = Marshal.PtrToStructure(hwnd_activate_input, StructureType)
-    Marshal.FreeHGlobal(hwnd_activate_input)
+    Dim PtrBuffer As IntPtr = Marshal.AllocHGlobal(iLen)
+    Marshal.Copy(btData, ibyteIndex, PtrBuffer, iLen)
+    Dim result As Object = Marshal.PtrToStructure(PtrBuffer, StructureType)
+    Marshal.FreeHGlobal(PtrBuffer)
     Return result
   End Function
 
