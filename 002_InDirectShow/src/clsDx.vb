@@ -341,7 +341,6 @@ L0:
 
         Dim camCol As QuartzTypeLib.IAMCollection
 
-        m_DxFilGraphManager = Nothing
         m_DxFilGraphManager = New QuartzTypeLib.FilgraphManagerClass
 
         Dim j As Integer
@@ -442,7 +441,7 @@ L0:
     ''' bytes. A shorter source leaves the bitmap blank, and a Nothing source returns Nothing.
     ''' </summary>
     Private Function ArrayToImage(ByVal ArrSrc As Byte(), ByVal ImageSize As Size, ByVal PixelFormat As Imaging.PixelFormat) As Bitmap
-        Dim Pixels As Integer
+        Dim BytesInPixel As Integer
         Dim pbmd As Imaging.BitmapData
         Dim Length As Integer
         Dim RetBmp As Bitmap = Nothing
@@ -453,19 +452,19 @@ L0:
 
         Select Case PixelFormat
             Case Imaging.PixelFormat.Format24bppRgb
-                Pixels = 3
+                BytesInPixel = 3
             Case Imaging.PixelFormat.Format32bppRgb
-                Pixels = 4
+                BytesInPixel = 4
             ' Any format other than 32bpp is treated as 3 bytes per pixel.
             Case Else
-                Pixels = 3
+                BytesInPixel = 3
         End Select
 
         pbmd = RetBmp.LockBits(New Rectangle(0, 0, ImageSize.Width, ImageSize.Height), Imaging.ImageLockMode.WriteOnly, PixelFormat)
 
         ' Rows of the source are padded to four bytes, as a DIB's are, and go one by one to the
         ' bitmap's own stride.
-        Dim RowLength As Integer = ImageSize.Width * Pixels
+        Dim RowLength As Integer = ImageSize.Width * BytesInPixel
         Dim SrcStride As Integer = GetScanline(ImageSize, PixelFormat)
         Length = ImageSize.Height * SrcStride
 
@@ -876,7 +875,7 @@ L0:
     End Property
 
     Private Sub TimerGrab_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerGrab.Tick
-        Dim YuyBoIsNew As Boolean
+        Dim ImageIsNew As Boolean
         Dim GrabTimeWatch As Stopwatch
 
         ' A throttle time of 1 disables throttling, so every tick grabs.
@@ -904,7 +903,7 @@ L0:
         GrabTimeWatch.Start()
 
         'Get Image
-        YuyBoIsNew = CreateBitmapArray(m_ImageSize, m_BitsPerPixel, m_Stride)
+        ImageIsNew = CreateBitmapArray(m_ImageSize, m_BitsPerPixel, m_Stride)
 
         ' The demo watermark is applied only when the licence level is Demo or lower. If
         ' drawing throws, the frame is sent without it.
@@ -935,7 +934,7 @@ L0:
 
 
         'Send Image.. 
-        If YuyBoIsNew Then
+        If ImageIsNew Then
             Try
                 ThreadHelp(3, m_ImageIdentifier, "clsDx:ImageArrayIsReady " & vbTab & _
                            " | " & ImageSize.ToString & ", " & m_BitsPerPixel.ToString & ", " & Stride.ToString)
