@@ -253,8 +253,7 @@ Friend Module modTB
       Next
     End If
     If OptionFlag = 2 Then
-      TB_Decode = Wort
-      TB_Decode = DecryptWithMD5Key(TB_Decode)
+      TB_Decode = DecryptWithMD5Key(Wort)
     End If
   End Function
 

@@ -257,11 +257,9 @@ Namespace TB.String
             If OptionFlag = 2 Then
 
                 ' Flag 2 skipped the shift loop, so the input itself is decrypted.
-                a = Wort
-
                 ' Input that is not Base64 throws FormatException. A wrong key or altered data
                 ' usually throws CryptographicException from the padding check.
-                a = DecryptWithMD5Key(a)
+                a = DecryptWithMD5Key(Wort)
 
             End If
 
