@@ -22,13 +22,12 @@ Public Class frmMessageBox
         If AutoUnvisibleSeconds > 0 Then
             UnvisibleTime = AutoUnvisibleSeconds
             If AutoUnvisibleSeconds > -1 Then TimerUnvisible.Enabled = True
-            btnOK.Text = "OK"
 
         Else
             ' Without auto-hide the countdown of an earlier message stops.
             TimerUnvisible.Enabled = False
-            btnOK.Text = "OK"
         End If
+        btnOK.Text = "OK"
 
         Me.Show()
         Me.Height = 180
